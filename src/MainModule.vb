@@ -1,4 +1,3 @@
-Imports System.Text.RegularExpressions
 Module MainModule
 
     Sub Main(ByVal args As String())
@@ -6,10 +5,10 @@ Module MainModule
         ' profile folder whose name equals this argument gets no fresh backup.
         Dim strAdminName As String = args(0)
         Dim localAppData As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData)
-        ' The user name is used as a regex pattern to cut the local AppData path around the
-        ' profile folder. For example, C:\Users\bob\AppData\Local splits into "C:\Users\" and
-        ' "\AppData\Local".
-        Dim dirArray() As String = Regex.Split(localAppData, Environment.UserName)
+        ' The local AppData path is cut around the current user's profile folder. For example,
+        ' C:\Users\bob\AppData\Local splits into "C:\Users\" and "\AppData\Local".
+        Dim profileDir As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.UserProfile)
+        Dim dirArray() As String = {IO.Path.GetDirectoryName(profileDir) & "\", localAppData.Substring(profileDir.Length)}
 
         Dim lsAppDir As String = dirArray(0)
         Dim lsAppRest As String = dirArray(1)

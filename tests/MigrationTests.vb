@@ -9,17 +9,19 @@ Public Class MigrationTests
         Dim users As String = IO.Path.Combine(NewFolder(), "Users")
         Dim alice As String = IO.Path.Combine(users, "alice", AppDir)
         Dim bob As String = IO.Path.Combine(users, "bob", AppDir)
-        Dim admin As String = IO.Path.Combine(users, "admin", AppDir)
+        ' The admin's profile folder differs from the user name in case and suffix, as Windows may name it.
+        Dim admin As String = IO.Path.Combine(users, "admin.CORP", AppDir)
         WriteSettings(alice, "AudioSettings.xml", FullSettings("a", "70", "1"))
         WriteSettings(bob, "AudioSettings.xml", FullSettings("b", "loud", "2"))
         IO.Directory.CreateDirectory(IO.Path.Combine(users, "carol", "AppData", "Local"))
         WriteSettings(admin, "AudioSettings.xml", FullSettings("new", "10", "0"))
         WriteSettings(IO.Path.Combine(admin, "Old"), "AudioSettings.xml", FullSettings("old", "30", "3"))
 
-        Dim start As New ProcessStartInfo("mono", """" & GetType(AudioSettingsXML).Assembly.Location & """ admin")
+        Dim start As New ProcessStartInfo("mono", """" & GetType(AudioSettingsXML).Assembly.Location & """ admin.CORP")
         start.UseShellExecute = False
-        start.EnvironmentVariables("USER") = "admin"
-        start.EnvironmentVariables("XDG_DATA_HOME") = IO.Path.Combine(users, "admin", "AppData", "Local")
+        start.EnvironmentVariables("USER") = "Admin"
+        start.EnvironmentVariables("HOME") = IO.Path.Combine(users, "admin.CORP")
+        start.EnvironmentVariables("XDG_DATA_HOME") = IO.Path.Combine(users, "admin.CORP", "AppData", "Local")
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using program As Process = Process.Start(start)
             program.WaitForExit()
