@@ -8,10 +8,8 @@ Module MainModule
         ' The local AppData path is cut around the current user's profile folder. For example,
         ' C:\Users\bob\AppData\Local splits into "C:\Users\" and "\AppData\Local".
         Dim profileDir As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.UserProfile)
-        Dim dirArray() As String = {IO.Path.GetDirectoryName(profileDir) & "\", localAppData.Substring(profileDir.Length)}
-
-        Dim lsAppDir As String = dirArray(0)
-        Dim lsAppRest As String = dirArray(1)
+        Dim lsAppDir As String = IO.Path.GetDirectoryName(profileDir) & "\"
+        Dim lsAppRest As String = localAppData.Substring(profileDir.Length)
 
         Dim di As IO.DirectoryInfo = New IO.DirectoryInfo(lsAppDir)
         Dim lsNewAppDir As String
