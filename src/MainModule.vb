@@ -8,19 +8,19 @@ Module MainModule
         ' The local AppData path is cut around the current user's profile folder. For example,
         ' C:\Users\bob\AppData\Local splits into "C:\Users\" and "\AppData\Local".
         Dim profileDir As String = System.Environment.GetFolderPath(System.Environment.SpecialFolder.UserProfile)
-        Dim lsAppDir As String = IO.Path.GetDirectoryName(profileDir) & "\"
+        Dim lsUsersDir As String = IO.Path.GetDirectoryName(profileDir) & "\"
         Dim lsAppRest As String = localAppData.Substring(profileDir.Length)
 
-        Dim di As IO.DirectoryInfo = New IO.DirectoryInfo(lsAppDir)
+        Dim di As IO.DirectoryInfo = New IO.DirectoryInfo(lsUsersDir)
         Dim lsNewAppDir As String
-        For Each a As IO.DirectoryInfo In di.GetDirectories
+        For Each profile As IO.DirectoryInfo In di.GetDirectories
             ' This rebuilds the same AppData tail under every sibling profile, e.g.
             ' C:\Users\alice\AppData\Local\Calritra Express.
-            lsNewAppDir = lsAppDir & a.Name & lsAppRest & "\Calritra Express"
+            lsNewAppDir = lsUsersDir & profile.Name & lsAppRest & "\Calritra Express"
             Try
                 ' The named profile is converted from whatever its Old folder already holds.
                 ' Nothing is copied first.
-                If a.Name = strAdminName Then
+                If profile.Name = strAdminName Then
                     ConvertAudioSettings(lsNewAppDir)
                 Else
                     If IO.Directory.Exists(lsNewAppDir) Then
