@@ -72,7 +72,8 @@ Module MainModule
 End Module
 
 Public Class AudioSettingsXML
-    Private Audio_XMLPath As String : Private audio_ds As DataSet
+    Private Audio_XMLPath As String
+    Private audio_ds As DataSet
     Private audio_dr As DataRow
 
     ' AudioSettings
